@@ -1,0 +1,8 @@
+Namespace Enums
+
+    Public Enum ExcludeFromCodeCoverageReasons
+        ControllerMethod
+        TestDataAccess
+    End Enum
+
+End Namespace

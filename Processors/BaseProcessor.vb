@@ -1,0 +1,36 @@
+''' <summary>
+''' Holds a processor's connection string and opens its PostgreSQL connections. The parameterless
+''' constructor uses the application's default connection string, the environment variable
+''' SERVICES_CONNECTION_STRING.
+''' </summary>
+Public MustInherit Class BaseProcessor
+
+    Public Const ConnectionStringVariable As String = "SERVICES_CONNECTION_STRING"
+
+    Protected ReadOnly ConnectionString As String
+
+    Shared Sub New()
+        DefaultTypeMap.MatchNamesWithUnderscores = True
+    End Sub
+
+    Protected Sub New()
+        Me.New(Environment.GetEnvironmentVariable(ConnectionStringVariable))
+    End Sub
+
+    Protected Sub New(connectionString As String)
+        If String.IsNullOrWhiteSpace(connectionString) Then
+            Throw New InvalidOperationException("No connection string: set " & ConnectionStringVariable & ".")
+        End If
+        Me.ConnectionString = connectionString
+    End Sub
+
+    ''' <summary>
+    ''' Opens a new connection; the caller disposes it.
+    ''' </summary>
+    Protected Function OpenConnection() As NpgsqlConnection
+        Dim connection As New NpgsqlConnection(ConnectionString)
+        connection.Open()
+        Return connection
+    End Function
+
+End Class
