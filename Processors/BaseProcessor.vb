@@ -33,4 +33,31 @@ Public MustInherit Class BaseProcessor
         Return connection
     End Function
 
+    ''' <summary>
+    ''' Runs a statement on a connection of its own.
+    ''' </summary>
+    Protected Sub Execute(sql As String, Optional param As Object = Nothing)
+        Using connection = OpenConnection()
+            connection.Execute(sql, param)
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' The first column of the first row, or the type's default when there is none.
+    ''' </summary>
+    Protected Function ExecuteScalar(Of T)(sql As String, Optional param As Object = Nothing) As T
+        Using connection = OpenConnection()
+            Return connection.ExecuteScalar(Of T)(sql, param)
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' The rows of a query, each mapped to T.
+    ''' </summary>
+    Protected Function Query(Of T)(sql As String, Optional param As Object = Nothing) As List(Of T)
+        Using connection = OpenConnection()
+            Return connection.Query(Of T)(sql, param).ToList()
+        End Using
+    End Function
+
 End Class

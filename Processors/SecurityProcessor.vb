@@ -12,12 +12,10 @@ Public Class SecurityProcessor
     End Sub
 
     Public Function IsUserAuthorized(userID As Integer, permissionKey As String) As Boolean
-        Using connection = OpenConnection()
-            Return connection.ExecuteScalar(Of Boolean)(
-                "SELECT EXISTS (SELECT 1 FROM user_roles ur JOIN role_permissions rp ON rp.role_id = ur.role_id " &
-                "WHERE ur.user_id = @userID AND rp.permission_key = @permissionKey)",
-                New With {userID, permissionKey})
-        End Using
+        Return ExecuteScalar(Of Boolean)(
+            "SELECT EXISTS (SELECT 1 FROM user_roles ur JOIN role_permissions rp ON rp.role_id = ur.role_id " &
+            "WHERE ur.user_id = @userID AND rp.permission_key = @permissionKey)",
+            New With {userID, permissionKey})
     End Function
 
 End Class

@@ -26,9 +26,7 @@ Public Class UtilitiesProcesor
 #Region "Event log, backup, server and workstation"
 
     Public Sub AddEventLog(eventLogArgs As EventLogArgs)
-        Using connection = OpenConnection()
-            connection.Execute("INSERT INTO event_log (user_id, event_description) VALUES (@UserId, @EventDescription)", eventLogArgs)
-        End Using
+        Execute("INSERT INTO event_log (user_id, event_description) VALUES (@UserId, @EventDescription)", eventLogArgs)
     End Sub
 
     ''' <summary>
@@ -53,21 +51,17 @@ Public Class UtilitiesProcesor
     End Sub
 
     Public Sub UpdateDocuProServerInfo(args As DPServerInfoArgs)
-        Using connection = OpenConnection()
-            connection.Execute("INSERT INTO server_info (server_name, docupro_version) VALUES (@ServerName, @DocuProVersion) " &
-                               "ON CONFLICT (server_name) DO UPDATE SET docupro_version = EXCLUDED.docupro_version, updated_on = now()", args)
-        End Using
+        Execute("INSERT INTO server_info (server_name, docupro_version) VALUES (@ServerName, @DocuProVersion) " &
+            "ON CONFLICT (server_name) DO UPDATE SET docupro_version = EXCLUDED.docupro_version, updated_on = now()", args)
     End Sub
 
     ''' <summary>
     ''' Stores this workstation's name, version and operating system.
     ''' </summary>
     Public Sub UpdateWorkstationDetails(docuProVersion As String)
-        Using connection = OpenConnection()
-            connection.Execute("INSERT INTO workstations (workstation_name, docupro_version, os_version) VALUES (@workstationName, @docuProVersion, @osVersion) " &
-                               "ON CONFLICT (workstation_name) DO UPDATE SET docupro_version = EXCLUDED.docupro_version, os_version = EXCLUDED.os_version, updated_on = now()",
-                               New With {.workstationName = Environment.MachineName, docuProVersion, .osVersion = Environment.OSVersion.VersionString})
-        End Using
+        Execute("INSERT INTO workstations (workstation_name, docupro_version, os_version) VALUES (@workstationName, @docuProVersion, @osVersion) " &
+            "ON CONFLICT (workstation_name) DO UPDATE SET docupro_version = EXCLUDED.docupro_version, os_version = EXCLUDED.os_version, updated_on = now()",
+            New With {.workstationName = Environment.MachineName, docuProVersion, .osVersion = Environment.OSVersion.VersionString})
     End Sub
 
 #End Region
@@ -78,34 +72,26 @@ Public Class UtilitiesProcesor
     ''' Copies a profile's settings to a new profile for the given workstation; 0 when the profile is not found.
     ''' </summary>
     Public Function CopyExportProfile(copyExportProfileArgs As CopyExportProfileArgs) As Integer
-        Using connection = OpenConnection()
-            Return connection.ExecuteScalar(Of Integer)(
-                "INSERT INTO export_profiles (profile_name, workstation_name, profile_settings) " &
-                "SELECT @NewProfileName, @WorkstationName, profile_settings FROM export_profiles WHERE export_profile_id = @ProfileId " &
-                "RETURNING export_profile_id", copyExportProfileArgs)
-        End Using
+        Return ExecuteScalar(Of Integer)(
+            "INSERT INTO export_profiles (profile_name, workstation_name, profile_settings) " &
+            "SELECT @NewProfileName, @WorkstationName, profile_settings FROM export_profiles WHERE export_profile_id = @ProfileId " &
+            "RETURNING export_profile_id", copyExportProfileArgs)
     End Function
 
     Public Sub DeleteExportProfile(profileId As Integer)
-        Using connection = OpenConnection()
-            connection.Execute("DELETE FROM export_profiles WHERE export_profile_id = @profileId", New With {profileId})
-        End Using
+        Execute("DELETE FROM export_profiles WHERE export_profile_id = @profileId", New With {profileId})
     End Sub
 
     Public Function DoesExportProfileExistForWorkstation(profileName As String, workstationName As String) As Boolean
-        Using connection = OpenConnection()
-            Return connection.ExecuteScalar(Of Boolean)(
-                "SELECT EXISTS (SELECT 1 FROM export_profiles WHERE profile_name = @profileName AND workstation_name = @workstationName)",
-                New With {profileName, workstationName})
-        End Using
+        Return ExecuteScalar(Of Boolean)(
+            "SELECT EXISTS (SELECT 1 FROM export_profiles WHERE profile_name = @profileName AND workstation_name = @workstationName)",
+            New With {profileName, workstationName})
     End Function
 
     Public Function GetExportProfileComboBoxItems(criteria As ExportProfileCriteria) As List(Of StandardComboBoxItem)
-        Using connection = OpenConnection()
-            Return connection.Query(Of StandardComboBoxItem)(
-                "SELECT profile_name AS display_text, export_profile_id AS value FROM export_profiles " &
-                "WHERE @WorkstationName::text IS NULL OR workstation_name = @WorkstationName ORDER BY profile_name", criteria).ToList()
-        End Using
+        Return Query(Of StandardComboBoxItem)(
+            "SELECT profile_name AS display_text, export_profile_id AS value FROM export_profiles " &
+            "WHERE @WorkstationName::text IS NULL OR workstation_name = @WorkstationName ORDER BY profile_name", criteria)
     End Function
 
 #End Region
@@ -159,21 +145,17 @@ Public Class UtilitiesProcesor
     End Function
 
     Public Sub SetOption(criteria As OptionCriteria)
-        Using connection = OpenConnection()
-            connection.Execute("INSERT INTO options (option_key, user_id, option_value) VALUES (@OptionKey, @UserId, @OptionValue) " &
-                               "ON CONFLICT (option_key, COALESCE(user_id, 0)) DO UPDATE SET option_value = EXCLUDED.option_value", criteria)
-        End Using
+        Execute("INSERT INTO options (option_key, user_id, option_value) VALUES (@OptionKey, @UserId, @OptionValue) " &
+            "ON CONFLICT (option_key, COALESCE(user_id, 0)) DO UPDATE SET option_value = EXCLUDED.option_value", criteria)
     End Sub
 
     ''' <summary>
     ''' The option's stored value, one item when stored; a criteria without UserId reads the global option.
     ''' </summary>
     Private Function _ReadOption(criteria As OptionCriteria) As List(Of String)
-        Using connection = OpenConnection()
-            Return connection.Query(Of String)(
-                "SELECT option_value FROM options WHERE option_key = @OptionKey AND user_id IS NOT DISTINCT FROM @UserId",
-                New With {criteria.OptionKey, criteria.UserId}).ToList()
-        End Using
+        Return Query(Of String)(
+            "SELECT option_value FROM options WHERE option_key = @OptionKey AND user_id IS NOT DISTINCT FROM @UserId",
+            New With {criteria.OptionKey, criteria.UserId})
     End Function
 
 #End Region
@@ -333,10 +315,7 @@ Public Class UtilitiesProcesor
     Public Function GetStatesForSelection(includeBlankEntry As Boolean) As List(Of StandardComboBoxItem)
         Dim items As New List(Of StandardComboBoxItem)
         If includeBlankEntry Then items.Add(New StandardComboBoxItem With {.DisplayText = String.Empty})
-        Using connection = OpenConnection()
-            items.AddRange(connection.Query(Of StandardComboBoxItem)(
-                "SELECT state_abbreviation AS display_text, state_id AS value FROM states ORDER BY state_abbreviation"))
-        End Using
+        items.AddRange(Query(Of StandardComboBoxItem)("SELECT state_abbreviation AS display_text, state_id AS value FROM states ORDER BY state_abbreviation"))
         Return items
     End Function
 
@@ -344,11 +323,8 @@ Public Class UtilitiesProcesor
     ''' The state with criteria.StateId when it has a value, else with the abbreviation; Nothing when none.
     ''' </summary>
     Public Function GetStateEntity(criteria As StateCriteria) As StateEntity
-        Using connection = OpenConnection()
-            Return connection.QueryFirstOrDefault(Of StateEntity)(
-                "SELECT state_id, state_abbreviation, state_name FROM states WHERE " &
-                If(criteria.StateId.HasValue, "state_id = @StateId", "state_abbreviation = upper(@StateAbbreviation)"), criteria)
-        End Using
+        Return Query(Of StateEntity)("SELECT state_id, state_abbreviation, state_name FROM states WHERE " &
+                                     If(criteria.StateId.HasValue, "state_id = @StateId", "state_abbreviation = upper(@StateAbbreviation)"), criteria).FirstOrDefault()
     End Function
 
 #End Region
@@ -360,14 +336,11 @@ Public Class UtilitiesProcesor
     ''' key is the issuer's signature over its terms.
     ''' </summary>
     Public Function IsLicensedFor(moduleKey As String, server As String, database As String) As Boolean
-        Dim licenses As List(Of (SignedText As String, LicenseKey As String))
-        Using connection = OpenConnection()
-            licenses = connection.Query(Of (SignedText As String, LicenseKey As String))(
-                "SELECT module_key || '|' || server_name || '|' || database_name || '|' || to_char(expiration_date, 'YYYY-MM-DD'), license_key " &
-                "FROM licenses WHERE lower(module_key) = lower(@moduleKey) AND lower(server_name) = lower(@server) " &
-                "AND lower(database_name) = lower(@database) AND expiration_date >= current_date",
-                New With {moduleKey, server, database}).ToList()
-        End Using
+        Dim licenses = Query(Of (SignedText As String, LicenseKey As String))(
+            "SELECT module_key || '|' || server_name || '|' || database_name || '|' || to_char(expiration_date, 'YYYY-MM-DD'), license_key " &
+            "FROM licenses WHERE lower(module_key) = lower(@moduleKey) AND lower(server_name) = lower(@server) " &
+            "AND lower(database_name) = lower(@database) AND expiration_date >= current_date",
+            New With {moduleKey, server, database})
         Return licenses.Any(Function(license) _IsLicenseKeyValid(license.SignedText, license.LicenseKey))
     End Function
 
