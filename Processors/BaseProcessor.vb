@@ -60,4 +60,28 @@ Public MustInherit Class BaseProcessor
         End Using
     End Function
 
+    ''' <summary>
+    ''' The items of a selection query (display_text, value), after a first item with firstItemText
+    ''' and value 0 when includeFirstItem is set.
+    ''' </summary>
+    Protected Function SelectionItems(sql As String, param As Object, includeFirstItem As Boolean, Optional firstItemText As String = "") As List(Of StandardComboBoxItem)
+        Dim items As New List(Of StandardComboBoxItem)
+        If includeFirstItem Then items.Add(New StandardComboBoxItem With {.DisplayText = If(firstItemText, String.Empty)})
+        items.AddRange(Query(Of StandardComboBoxItem)(sql, param))
+        Return items
+    End Function
+
+    ''' <summary>
+    ''' Runs a delete; when other rows still refer to the row, nothing is deleted and the one
+    ''' validation item returned gives inUseMessage.
+    ''' </summary>
+    Protected Function DeleteUnlessInUse(sql As String, param As Object, inUseMessage As String) As List(Of ValidationItem)
+        Try
+            Execute(sql, param)
+            Return New List(Of ValidationItem)
+        Catch ex As PostgresException When ex.SqlState = PostgresErrorCodes.ForeignKeyViolation
+            Return New List(Of ValidationItem) From {New ValidationItem With {.PropertyName = ex.TableName, .Message = inUseMessage}}
+        End Try
+    End Function
+
 End Class

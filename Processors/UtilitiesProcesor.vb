@@ -313,10 +313,7 @@ Public Class UtilitiesProcesor
 #Region "States"
 
     Public Function GetStatesForSelection(includeBlankEntry As Boolean) As List(Of StandardComboBoxItem)
-        Dim items As New List(Of StandardComboBoxItem)
-        If includeBlankEntry Then items.Add(New StandardComboBoxItem With {.DisplayText = String.Empty})
-        items.AddRange(Query(Of StandardComboBoxItem)("SELECT state_abbreviation AS display_text, state_id AS value FROM states ORDER BY state_abbreviation"))
-        Return items
+        Return SelectionItems("SELECT state_abbreviation AS display_text, state_id AS value FROM states ORDER BY state_abbreviation", Nothing, includeBlankEntry)
     End Function
 
     ''' <summary>

@@ -30,6 +30,10 @@ Public Class DatabaseFixture
         End Using
     End Function
 
+    Public Function AddUser(userName As String) As Integer
+        Return Query(Of Integer)("INSERT INTO users (user_name) VALUES (@userName) RETURNING user_id", New With {userName}).Single()
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         NpgsqlConnection.ClearAllPools()
         For Each name As String In _databases
