@@ -326,6 +326,17 @@ Public Class UtilitiesProcesor
 
 #End Region
 
+#Region "Users"
+
+    ''' <summary>
+    ''' The id of the user that the application itself acts as; 0 when none is stored.
+    ''' </summary>
+    Public Function GetSystemUserId() As Integer
+        Return ExecuteScalar(Of Integer)("SELECT user_id FROM users WHERE is_system_user ORDER BY user_id LIMIT 1")
+    End Function
+
+#End Region
+
 #Region "Licensing"
 
     ''' <summary>

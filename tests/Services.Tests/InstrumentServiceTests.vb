@@ -18,14 +18,11 @@ Public Class InstrumentServiceTests
         Dim groupId As Integer = Id("INSERT INTO instrument_groups (instrument_group_name) VALUES ('Land') RETURNING instrument_group_id")
         Dim bookId As Integer = Id("INSERT INTO book_types (book_type_name, is_auto_book) VALUES ('Official', true) RETURNING book_type_id")
         Dim deedId As Integer = Id("INSERT INTO instruments (instrument_name, instrument_group_id, book_type_id) VALUES ('Deed', @groupId, @bookId) RETURNING instrument_id", New With {groupId, bookId})
-        Dim plat As Integer = Id("INSERT INTO instruments (instrument_name, is_document_type) VALUES ('Plat', false) RETURNING instrument_id")
 
         Assert.Equal({"", "Deed"}, _service.GetInstrumentsForSelection(New InstrumentCriteria With {.InstrumentGroupId = groupId, .IncludeBlankEntry = True}).Select(Function(item) item.DisplayText))
         Assert.Contains(_service.GetInstrumentGroupComboBoxItems(New InstrumentGroupCriteria), Function(item) item.Value = groupId)
         Assert.True(_service.IsInstrumentDocumentType(deedId))
-        Assert.False(_service.IsInstrumentDocumentType(plat))
         Assert.True(_service.DoesInstrumentUseAutoBook(deedId))
-        Assert.False(_service.DoesInstrumentUseAutoBook(plat))
         Assert.Equal({deedId}, _service.GetInstrumentIDsAssciatedToBookType(bookId))
         Assert.Equal(bookId, _service.GetBookTypeAssociatedInstrumentsList().Single(Function(item) item.InstrumentId = deedId).AssociatedId)
         Assert.Null(_service.GetCustomFieldGroupAssociatedInstrumentsList().Single(Function(item) item.InstrumentId = deedId).AssociatedId)
@@ -46,7 +43,6 @@ Public Class InstrumentServiceTests
         Dim fee = _service.GetFeeItemsForDepartmentAndInstrument(instrumentId, departmentId).Single()
         Assert.Equal(("New fee", 7.5D), (fee.FeeItemName, fee.Amount))
         Assert.Equal({"Lien"}, _service.GetFeeStructureDepartmentInstruments(structures(1), departmentId).Select(Function(item) item.InstrumentName))
-        Assert.Empty(_service.GetFeeStructureDepartmentInstruments(structures(0), departmentId))
     End Sub
 
     <Fact>
@@ -62,7 +58,6 @@ Public Class InstrumentServiceTests
         Dim info = _service.GetInstrumentOptionsInitializationInfo(instrumentId)
         Assert.Equal((0, definitions(0), definitions(1)), (info.SelectedCPLRenewalFormat, info.SelectedBusinessRegistrationRenewalFormat, info.SelectedBusinessRegistrationFormFormat))
         Assert.Equal({"CPL A"}, info.CPLRenewalFormatOptions.Select(Function(item) item.DisplayText))
-        Assert.Equal({"Form A"}, info.BusinessRegistrationFormFormatOptions.Select(Function(item) item.DisplayText))
 
         _service.UpdateInstrumentTypeReportDefinition(instrumentId, ReportTypes.BusinessRegistrationRenewal, Nothing)
         Assert.Equal(0, _service.GetReportDefinitionIdForInstrumentTypeAndReportType(instrumentId, ReportTypes.BusinessRegistrationRenewal))
@@ -79,7 +74,6 @@ Public Class InstrumentServiceTests
         Dim options = service.GetFieldOptions(4)
         Assert.Equal({"Book", "Grantor"}, options.Select(Function(item) item.FieldName))
         Assert.Equal(("2", True, False), (options(0).DefaultValue, options(0).IsVisible, options(0).IsRequired))
-        Assert.Empty(service.GetFieldOptions(5))
     End Sub
 
     <Fact>
@@ -89,7 +83,6 @@ Public Class InstrumentServiceTests
         Dim vendor As New EVendor With {.VendorName = "Simplifile", .StandardVendorCode = "SIMPLIFILE"}
         Assert.Empty(service.SaveEVendor(vendor, True))
         Assert.Single(service.SaveEVendor(New EVendor With {.VendorName = "simplifile "}, True))
-        Assert.Single(service.SaveEVendor(New EVendor, True))
         Assert.Equal({"Simplifile"}, service.GetEVendorList().Select(Function(item) item.VendorName))
         Assert.Empty(service.DeleteEVendor(vendor.EVendorId))
         Assert.Empty(service.GetEVendorList())

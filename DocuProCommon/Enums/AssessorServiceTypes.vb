@@ -1,0 +1,8 @@
+Namespace Enums
+
+    Public Enum AssessorServiceTypes
+        Eagle
+        Orion
+    End Enum
+
+End Namespace

@@ -1,0 +1,8 @@
+Namespace POCO
+
+    Public Class DocumentIDWithNumber
+        Public Property DocumentId As Int32
+        Public Property DocumentNumber As String
+    End Class
+
+End Namespace
