@@ -1,0 +1,7 @@
+Namespace Enums
+
+    Public Enum FieldValidationContexts
+        MarriageSettings = 1
+    End Enum
+
+End Namespace
