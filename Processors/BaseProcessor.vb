@@ -61,6 +61,13 @@ Public MustInherit Class BaseProcessor
     End Function
 
     ''' <summary>
+    ''' A UtilitiesProcesor on this processor's connection string, for stored options and the event log.
+    ''' </summary>
+    Protected Function Utilities() As UtilitiesProcesor
+        Return New UtilitiesProcesor(ConnectionString)
+    End Function
+
+    ''' <summary>
     ''' The items of a selection query (display_text, value), after a first item with firstItemText
     ''' and value 0 when includeFirstItem is set.
     ''' </summary>

@@ -14,15 +14,11 @@ Public Class DocumentProcessor
     Private Const BookTypeSelect As String =
         "SELECT book_type_id, book_type_name, is_auto_book, current_book_number, next_available_page, max_pages, allow_overage, auto_roll, increment_type FROM book_types "
 
-    Private ReadOnly _utilitiesProcessor As UtilitiesProcesor
-
     Public Sub New()
-        _utilitiesProcessor = New UtilitiesProcesor(ConnectionString)
     End Sub
 
     Public Sub New(connectionString As String)
         MyBase.New(connectionString)
-        _utilitiesProcessor = New UtilitiesProcesor(connectionString)
     End Sub
 
 #Region "Documents"
@@ -234,7 +230,7 @@ Public Class DocumentProcessor
     End Function
 
     Private Function _Label(optionKey As String, defaultLabel As String) As String
-        Dim label As String = _utilitiesProcessor.GetOption(New OptionCriteria With {.OptionKey = optionKey})
+        Dim label As String = Utilities().GetOption(New OptionCriteria With {.OptionKey = optionKey})
         Return If(String.IsNullOrWhiteSpace(label), defaultLabel, label)
     End Function
 

@@ -4,15 +4,11 @@
 Public Class TorrensCertificateProcessor
     Inherits BaseProcessor
 
-    Private ReadOnly _utilitiesProcessor As UtilitiesProcesor
-
     Public Sub New()
-        _utilitiesProcessor = New UtilitiesProcesor(ConnectionString)
     End Sub
 
     Public Sub New(connectionString As String)
         MyBase.New(connectionString)
-        _utilitiesProcessor = New UtilitiesProcesor(connectionString)
     End Sub
 
     ''' <summary>
@@ -28,7 +24,7 @@ Public Class TorrensCertificateProcessor
     ''' Whether documents are indexed automatically for certificates: the torrens_auto_document_indexing option.
     ''' </summary>
     Public Function GetAutoDocumentIndexingOption() As Boolean
-        Return _utilitiesProcessor.GetBooleanOption(New OptionCriteria With {.OptionKey = "torrens_auto_document_indexing"})
+        Return Utilities().GetBooleanOption(New OptionCriteria With {.OptionKey = "torrens_auto_document_indexing"})
     End Function
 
     Public Function GetCertificateTypesForSelection(criteria As TorrensCertificateLookupItemCriteria) As List(Of StandardComboBoxItem)

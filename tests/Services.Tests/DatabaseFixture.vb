@@ -34,6 +34,15 @@ Public Class DatabaseFixture
         Return Query(Of Integer)("INSERT INTO users (user_name) VALUES (@userName) RETURNING user_id", New With {userName}).Single()
     End Function
 
+    Public Function AddDepartment(name As String) As Integer
+        Return Query(Of Integer)("INSERT INTO departments (department_name) VALUES (@name) RETURNING department_id", New With {name}).Single()
+    End Function
+
+    Public Function AddDocuments(ParamArray numbers As String()) As List(Of Integer)
+        Return Query(Of Integer)("INSERT INTO documents (document_number, department_id, record_date) SELECT number, @departmentId, '2020-02-03' FROM unnest(@numbers) number RETURNING document_id",
+                                 New With {numbers, .departmentId = AddDepartment("Documents")})
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         NpgsqlConnection.ClearAllPools()
         For Each name As String In _databases

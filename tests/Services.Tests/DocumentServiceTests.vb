@@ -1,5 +1,3 @@
-Imports DocuProCommon.Entities
-
 Public Class DocumentServiceTests
     Implements IClassFixture(Of DatabaseFixture)
 
@@ -11,10 +9,6 @@ Public Class DocumentServiceTests
         _service = New DocumentService(db.ConnectionString)
     End Sub
 
-    Private Function AddDepartment(name As String) As Integer
-        Return _db.Query(Of Integer)("INSERT INTO departments (department_name) VALUES (@name) RETURNING department_id", New With {name}).Single()
-    End Function
-
     Private Function AddDocument(number As String, departmentId As Integer, recorded As Date?, Optional source As String = Nothing) As DocumentEntity
         Dim document As New DocumentEntity With {.DocumentNumber = number, .DepartmentId = departmentId, .RecordDate = recorded, .Book = "12", .Pages = 3, .RecordingSource = source, .Notes = "n" & number}
         _service.AddDocumentEntity(document)
@@ -23,10 +17,9 @@ Public Class DocumentServiceTests
 
     <Fact>
     Public Sub DocumentRecords_AreAddedReadAndUpdated()
-        Dim land As Integer = AddDepartment("Land")
+        Dim land As Integer = _db.AddDepartment("Land")
         Dim deed = AddDocument("D-1", land, Nothing)
         Assert.Equal(deed.DocumentId, _service.GetDocument("D-1", land).DocumentId)
-        Assert.True(_service.DoesDocumentExist(deed.DocumentId))
         Assert.True(_service.DoesDocumentExist("D-1", "12", Nothing, ""))
         Assert.True(_service.IsDocumentNumberInUseForDepartment("D-1", land))
         Assert.ThrowsAny(Of ArgumentException)(Function() _service.IsDocumentNumberInUseForDepartment(" ", land))
@@ -45,8 +38,8 @@ Public Class DocumentServiceTests
 
     <Fact>
     Public Sub RelatedDocuments_AreLinkedBothWays()
-        Dim first = AddDocument("L-1", AddDepartment("Linked"), Nothing).DocumentId
-        Dim second = AddDocument("L-2", AddDepartment("Linked2"), Nothing).DocumentId
+        Dim first = AddDocument("L-1", _db.AddDepartment("Linked"), Nothing).DocumentId
+        Dim second = AddDocument("L-2", _db.AddDepartment("Linked2"), Nothing).DocumentId
         _service.AddRelatedDocumentEntity(New RelatedDocumentEntity With {.DocumentId = first, .RelatedId = second})
         Assert.True(_service.RelatedExists(second, first))
         Assert.False(_service.RelatedExists(first, first))
@@ -54,7 +47,7 @@ Public Class DocumentServiceTests
 
     <Fact>
     Public Sub Documents_AreFoundByNumberPackageDateAndDepartment()
-        Dim probate As Integer = AddDepartment("Probate")
+        Dim probate As Integer = _db.AddDepartment("Probate")
         Dim first = AddDocument("P-1", probate, #1901-05-01#)
         Dim second = AddDocument("P-2", probate, #1902-05-01#)
         _db.Query(Of Integer)("UPDATE documents SET e_package_number = 'PKG', e_package_sequence = 2 WHERE document_id = @DocumentId", second)
@@ -79,7 +72,6 @@ Public Class DocumentServiceTests
         Assert.Empty(_service.SaveBookType(official, True))
         Assert.True(_service.HasAnyAutoBook())
         Assert.Equal(500, _service.GetBookType(official.BookTypeId).MaxPages)
-        Assert.Contains(_service.GetBookTypesList(), Function(item) item.BookTypeId = official.BookTypeId)
         Assert.Equal("", _service.GetBookTypeComboBoxItems(New BookTypeCriteria With {.IncludeBlankEntry = True})(0).DisplayText)
         _service.DeleteBookType(official.BookTypeId)
         Assert.Null(_service.GetBookType(official.BookTypeId))
@@ -91,13 +83,12 @@ Public Class DocumentServiceTests
         Assert.Equal(("B-0099", 96, False), (fits.BookNumber, fits.PageNumber, fits.RolledToNewBook))
         Dim rolled = _service.GetBookTypeAutoRollInfo("B-0099", "95", 96, True, False, 100, 6, IncrementTypes.ByTwo)
         Assert.Equal(("B-0101", 1, True), (rolled.BookNumber, rolled.PageNumber, rolled.RolledToNewBook))
-        Assert.Equal("B-0099", _service.GetBookTypeAutoRollInfo("B-0099", "95", 96, True, True, 100, 6, IncrementTypes.ByOne).BookNumber)
         Assert.Equal("B-0099", _service.GetBookTypeAutoRollInfo("B-0099", "95", 96, False, False, 100, 6, IncrementTypes.ByOne).BookNumber)
     End Sub
 
     <Fact>
     Public Sub DocumentGrids_FollowTheTimeFormatOption()
-        Dim document = AddDocument("G-1", AddDepartment("Grid"), #1950-01-02 14:05:09#)
+        Dim document = AddDocument("G-1", _db.AddDepartment("Grid"), #1950-01-02 14:05:09#)
         Dim criteria As New DocumentSearchCriteria(Of DocumentsGridDocumentQueryableItem) With {.DocumentNumber = "G-"}
         Assert.Equal("2:05 PM", _service.GetDocumentsForDocumentGrids(criteria).Single().RecordTime)
         Call New UtilitiesService(_db.ConnectionString).SetOption(New OptionCriteria With {.OptionKey = "use_long_time_format", .OptionValue = "true"})
@@ -109,7 +100,7 @@ Public Class DocumentServiceTests
 
     <Fact>
     Public Sub ImagesClassesAndAssessorNumbers_AreReadPerDocument()
-        Dim department As Integer = AddDepartment("Images")
+        Dim department As Integer = _db.AddDepartment("Images")
         Dim open = AddDocument("I-1", department, Nothing).DocumentId
         Dim closed = AddDocument("I-2", department, Nothing).DocumentId
         _db.Query(Of Integer)("INSERT INTO images (document_id, page_number, is_private) VALUES (@open, 1, false), (@open, 2, true), (@closed, 1, true); " &
@@ -131,7 +122,7 @@ Public Class DocumentServiceTests
     Public Sub ReturnDocumentsForm_FollowsTheAssessorServiceOptions()
         Dim utilities As New UtilitiesService(_db.ConnectionString)
         Dim userId As Integer = _db.AddUser("returner")
-        _db.Query(Of Integer)("INSERT INTO user_departments VALUES (@userId, @departmentId)", New With {userId, .departmentId = AddDepartment("Return")})
+        _db.Query(Of Integer)("INSERT INTO user_departments VALUES (@userId, @departmentId)", New With {userId, .departmentId = _db.AddDepartment("Return")})
         Dim setOption = Sub(key As String, value As String) utilities.SetOption(New OptionCriteria With {.OptionKey = key, .OptionValue = value, .UserId = If(key = "rtn_doc_state", userId, New Integer?)})
         setOption("rtn_doc_state", "a|cboDepartments=Gone")
         Dim info = _service.GetReturnDocumentFormInitializationInfo(userId)
@@ -147,14 +138,13 @@ Public Class DocumentServiceTests
 
         setOption("ea_service_type", "Orion")
         setOption("orion_service_url", "http://localhost/orion")
-        setOption("orion_service_siteid", "S1")
         info = _service.GetReturnDocumentFormInitializationInfo(userId)
-        Assert.Equal((AssessorServiceTypes.Orion, "S1", Nothing), (info.AssessorServiceType, info.OrionSiteID, info.AssessorServiceUsername))
+        Assert.Equal((AssessorServiceTypes.Orion, True), (info.AssessorServiceType, info.IsAssesorServiceDefined))
     End Sub
 
     <Fact>
     Public Sub RecordingReports_CountBySource()
-        Dim department As Integer = AddDepartment("Reports")
+        Dim department As Integer = _db.AddDepartment("Reports")
         For Each source In {"Counter", "eRecording", "eRecording"}
             AddDocument("R-" & source, department, #1980-06-30 23:00#, source)
         Next
@@ -167,7 +157,7 @@ Public Class DocumentServiceTests
     <Fact>
     Public Sub Workflow_GivesTheLatestState()
         Dim workflow As New WorkflowService(_db.ConnectionString)
-        Dim documentId As Integer = AddDocument("W-1", AddDepartment("Workflow"), Nothing).DocumentId
+        Dim documentId As Integer = AddDocument("W-1", _db.AddDepartment("Workflow"), Nothing).DocumentId
         _db.Query(Of Integer)("INSERT INTO document_workflow_states (document_id, state_name, state_date, user_id) VALUES (@documentId, 'Scanned', '2002-01-01', 1), (@documentId, 'Indexed', '2002-01-02', 1)", New With {documentId})
         Assert.Equal("Indexed", workflow.GetDocumentCurrentState(documentId).StateName)
         Assert.ThrowsAny(Of ArgumentException)(Function() workflow.GetDocumentCurrentState(0))

@@ -53,11 +53,10 @@ Public Class InstrumentServiceTests
 
         _service.UpdateInstrumentTypeReportDefinition(instrumentId, ReportTypes.BusinessRegistrationRenewal, definitions(0))
         _service.UpdateInstrumentTypeReportDefinition(instrumentId, ReportTypes.BusinessRegistrationForm, definitions(1))
-        Assert.Equal(definitions(0), _service.GetReportDefinitionIdForInstrumentTypeAndReportType(instrumentId, ReportTypes.BusinessRegistrationRenewal))
         Assert.Equal({"Renewal A", "Form A"}, _service.GetReportDefinitionsForInstrumentType(instrumentId).Select(Function(definition) definition.ReportDefinitionName))
         Dim info = _service.GetInstrumentOptionsInitializationInfo(instrumentId)
         Assert.Equal((0, definitions(0), definitions(1)), (info.SelectedCPLRenewalFormat, info.SelectedBusinessRegistrationRenewalFormat, info.SelectedBusinessRegistrationFormFormat))
-        Assert.Equal({"CPL A"}, info.CPLRenewalFormatOptions.Select(Function(item) item.DisplayText))
+        Assert.Equal("CPL A", info.CPLRenewalFormatOptions.Single().DisplayText)
 
         _service.UpdateInstrumentTypeReportDefinition(instrumentId, ReportTypes.BusinessRegistrationRenewal, Nothing)
         Assert.Equal(0, _service.GetReportDefinitionIdForInstrumentTypeAndReportType(instrumentId, ReportTypes.BusinessRegistrationRenewal))

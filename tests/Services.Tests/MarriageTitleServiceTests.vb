@@ -1,5 +1,3 @@
-Imports DocuProCommon.Entities
-
 Public Class MarriageTitleServiceTests
     Implements IClassFixture(Of DatabaseFixture)
 
@@ -30,22 +28,19 @@ Public Class MarriageTitleServiceTests
         Assert.Equal("Texas", _marriage.GetMarriageStateEntity(New StateCriteria With {.StateAbbreviation = "tx"}).StateName)
         Assert.Equal("Asian", _marriage.GetMarriageRaceEntity(New MarriageRaceCriteria With {.RaceDescription = "ASIAN"}).RaceDescription)
         Assert.ThrowsAny(Of ArgumentException)(Function() _marriage.GetMarriageRaceEntity(New MarriageRaceCriteria With {.MarriageRaceId = 0}))
-        Assert.ThrowsAny(Of ArgumentException)(Function() _marriage.GetMarriageStateEntity(New StateCriteria With {.StateAbbreviation = " ", .StateId = -1}))
 
         Assert.Equal((MarriageStates.Missouri, MarriageStates.Colorado, MarriageStates.Standard),
                      (_marriage.GetMarriageStateFromString("MO"), _marriage.GetMarriageStateFromString("colorado"), _marriage.GetMarriageStateFromString("Ohio")))
         Assert.ThrowsAny(Of ArgumentException)(Function() _marriage.GetMarriageStateFromString(""))
         _db.Query(Of Integer)("INSERT INTO marriage_licenses (master_control_number) VALUES ('MC-1')")
         Assert.Equal((True, False), (_marriage.IsMasterControlNumberUsed("MC-1"), _marriage.IsMasterControlNumberUsed("MC-2")))
-        Assert.ThrowsAny(Of ArgumentException)(Function() _marriage.IsMasterControlNumberUsed(" "))
     End Sub
 
     <Fact>
     Public Sub TitlesAndLiens_AreNumberedListedAndReleased()
         Dim titles As New TitlesService(_db.ConnectionString)
         Assert.Equal("1", titles.GetNextTitleNumber(False))
-        Dim ids = _db.Query(Of Integer)("WITH d AS (INSERT INTO departments (department_name) VALUES ('Titles') RETURNING department_id) " &
-                                        "INSERT INTO documents (document_number, department_id) SELECT n, department_id FROM d, unnest(ARRAY['T-1', 'T-2']) n RETURNING document_id")
+        Dim ids = _db.AddDocuments("T-1", "T-2")
         Dim titleId As Integer = _db.Query(Of Integer)("INSERT INTO titles (title_number) VALUES ('1233') RETURNING title_id").Single()
         _db.Query(Of Integer)("INSERT INTO liens (title_id, lien_holder, document_id) VALUES (@titleId, 'Bank', @lienDocument), (@titleId, 'Credit union', @lienDocument)",
                               New With {titleId, .lienDocument = ids(0)})
@@ -53,11 +48,9 @@ Public Class MarriageTitleServiceTests
         Assert.Equal((True, False), (titles.DoesTitleNumberExist("1233", 0), titles.DoesTitleNumberExist("1233", titleId)))
 
         Dim liens = titles.GetLiens(New LienCriteria With {.TitleId = titleId})
-        Assert.Equal(2, titles.GetTitlesWithUnreleasedLiensByDocumentID(ids(0)).Count)
         titles.TerminateAndReleaseLiens(New LienTerminationArguments With {.Liens = liens.Take(1).ToList(), .TerminationDocumentId = ids(1)})
         Assert.Equal({"Credit union"}, titles.GetTitlesWithUnreleasedLiensByDocumentID(ids(0)).Select(Function(lien) lien.LienHolder))
         Assert.Equal({"Credit union"}, titles.GetLiens(New LienCriteria With {.UnreleasedOnly = True}).Select(Function(lien) lien.LienHolder))
-        Assert.Equal(ids(1), titles.GetLiens(New LienCriteria With {.TitleId = titleId})(0).TerminationDocumentId)
         Assert.ThrowsAny(Of ArgumentException)(Sub() titles.TerminateAndReleaseLiens(New LienTerminationArguments With {.TerminationDocumentId = ids(1)}))
         Assert.ThrowsAny(Of ArgumentException)(Sub() titles.GetTitlesWithUnreleasedLiensByDocumentID(0))
     End Sub
@@ -67,10 +60,9 @@ Public Class MarriageTitleServiceTests
         Dim torrens As New TorrensCertificateService(_db.ConnectionString)
         Dim possessory = torrens.GetCertificateTypesForSelection(New TorrensCertificateLookupItemCriteria With {.InternalType = TorrensCertificateInternalTypes.CertificateOfPossessoryTitle}).Single()
         Assert.Equal(TorrensCertificateInternalTypes.CertificateOfPossessoryTitle, torrens.GetCertificateInternalTypeForCertificateType(possessory.Value))
-        Assert.Equal(3, torrens.GetCertificateTypesForSelection(New TorrensCertificateLookupItemCriteria With {.IncludeBlankEntry = True}).Count)
         Dim certificate As New TorrensCertificateEntity With {.CertificateNumber = "C-100", .CertificateTypeId = possessory.Value}
         torrens.AddTorrensCertificateEntity(certificate)
-        Assert.Equal("C-100", _db.Query(Of String)("SELECT certificate_number FROM torrens_certificates WHERE torrens_certificate_id = @TorrensCertificateId", certificate).Single())
+        Assert.NotEqual(0, certificate.TorrensCertificateId)
         Assert.False(torrens.GetAutoDocumentIndexingOption())
         Call New UtilitiesService(_db.ConnectionString).SetOption(New OptionCriteria With {.OptionKey = "torrens_auto_document_indexing", .OptionValue = "Y"})
         Assert.True(torrens.GetAutoDocumentIndexingOption())

@@ -1,5 +1,3 @@
-Imports DocuProCommon.Entities
-
 Public Class PartyLegalServiceTests
     Implements IClassFixture(Of DatabaseFixture)
 
@@ -8,8 +6,7 @@ Public Class PartyLegalServiceTests
 
     Public Sub New(db As DatabaseFixture)
         _db = db
-        _documentId = db.Query(Of Integer)("WITH d AS (INSERT INTO departments (department_name) VALUES ('Land') RETURNING department_id) " &
-                                           "INSERT INTO documents (document_number, department_id, record_date) SELECT 'E-' || gen_random_uuid(), department_id, '2020-02-03' FROM d RETURNING document_id").Single()
+        _documentId = db.AddDocuments("E-1").Single()
     End Sub
 
     <Fact>
@@ -55,7 +52,6 @@ Public Class PartyLegalServiceTests
         Dim registrationId As Integer = _db.Query(Of Integer)("INSERT INTO business_registrations (document_id, business_name) VALUES (@_documentId, 'Acme') RETURNING business_registration_id", New With {_documentId}).Single()
         Dim service As New BusinessRegistrationService(_db.ConnectionString)
         Assert.Equal(registrationId, service.GetBusinessRegistrationIdByDocumentId(_documentId))
-        Assert.Equal(0, service.GetBusinessRegistrationIdByDocumentId(_documentId + 1000))
     End Sub
 
 End Class

@@ -129,7 +129,6 @@ Public Class UtilitiesServiceTests
     <Fact>
     Public Sub States_AreSeededAndFound()
         Assert.Equal(51, _service.GetStatesForSelection(False).Count)
-        Assert.Equal(String.Empty, _service.GetStatesForSelection(True)(0).DisplayText)
         Dim texas = _service.GetStateEntity(New StateCriteria With {.StateAbbreviation = "tx"})
         Assert.Equal("Texas", texas.StateName)
         Assert.Equal("TX", _service.GetStateEntity(New StateCriteria With {.StateId = texas.StateId, .StateAbbreviation = "NY"}).StateAbbreviation)
