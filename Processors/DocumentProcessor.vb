@@ -286,12 +286,13 @@ Public Class DocumentProcessor
 
     ''' <summary>
     ''' The book and first page a new document of the given pages gets: the next available page of
-    ''' the current book while the document fits within maxPages, overage is allowed, or autoRoll
-    ''' is off; else page 1 of the next book, whose number steps by the incrementType value.
+    ''' the current book while the document fits within maxPages, overage is allowed and the next
+    ''' available page is within maxPages, or autoRoll is off; else page 1 of the next book, whose
+    ''' number steps by the incrementType value.
     ''' </summary>
     Public Function GetBookTypeAutoRollInfo(currentBookNumber As String, currentPageNumber As String, nextAvailablePage As Int32, autoRoll As Boolean,
                                             allowOverage As Boolean, maxPages As Int32, pages As Int32, incrementType As IncrementTypes) As AutoRollInfo
-        If Not autoRoll OrElse allowOverage OrElse nextAvailablePage + pages - 1 <= maxPages Then
+        If Not autoRoll OrElse nextAvailablePage + If(allowOverage, 0, pages - 1) <= maxPages Then
             Return New AutoRollInfo With {.BookNumber = currentBookNumber, .PageNumber = nextAvailablePage, .NextAvailablePage = nextAvailablePage + pages}
         End If
         Dim nextBook As String = Regex.Replace(currentBookNumber, "\d+$", Function(number) (CLng(number.Value) + incrementType).ToString().PadLeft(number.Length, "0"c))

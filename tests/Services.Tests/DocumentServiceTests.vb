@@ -84,6 +84,7 @@ Public Class DocumentServiceTests
         Dim rolled = _service.GetBookTypeAutoRollInfo("B-0099", "95", 96, True, False, 100, 6, IncrementTypes.ByTwo)
         Assert.Equal(("B-0101", 1, True), (rolled.BookNumber, rolled.PageNumber, rolled.RolledToNewBook))
         Assert.Equal("B-0099", _service.GetBookTypeAutoRollInfo("B-0099", "95", 96, False, False, 100, 6, IncrementTypes.ByOne).BookNumber)
+        Assert.Equal(("B-0099", "B-0100"), (_service.GetBookTypeAutoRollInfo("B-0099", "95", 96, True, True, 100, 6, IncrementTypes.ByOne).BookNumber, _service.GetBookTypeAutoRollInfo("B-0099", "95", 101, True, True, 100, 1, IncrementTypes.ByOne).BookNumber))
     End Sub
 
     <Fact>

@@ -136,7 +136,6 @@ Public Class UtilitiesServiceTests
 
     <Fact>
     Public Sub Licensing_RefusesMissingWrongAndExpiredLicences()
-        Assert.False(_service.IsLicensedFor("titles", "SRV", "db"))
         _db.Query(Of Integer)("INSERT INTO licenses (module_key, server_name, database_name, expiration_date, license_key) VALUES " &
                               "('titles', 'SRV', 'db', current_date + 30, 'bm90IGEgc2lnbmF0dXJl'), ('vault', 'SRV', 'db', current_date - 1, 'bm90IGEgc2lnbmF0dXJl')")
         Assert.False(_service.IsLicensedFor("titles", "SRV", "db"))

@@ -48,14 +48,15 @@ Public Class VaultExportServiceTests
     Public Sub IDocExport_ChecksLogsAndWritesTheSelectedDocuments()
         Dim export As New iDocSyncService(_db.ConnectionString)
         Dim folder As String = IO.Directory.CreateTempSubdirectory().FullName
-        _db.AddDocuments("X-1", "X-2", "Y-1")
+        _db.AddDocuments("X_1", "X_2", "XY1")
         Assert.Equal(2, export.PerformInitialExportValidation("Z-", folder & "/missing").Messages.Count)
         export.PerformInitialExportLogging()
         Assert.Equal(1, _db.Query(Of Integer)("SELECT count(*) FROM event_log WHERE event_description LIKE 'iDoc%'").Single())
 
-        Dim results = export.DoExport(New iDocExportCriteria With {.Filter = "X-", .FilePath = folder})
+        Dim results = export.DoExport(New iDocExportCriteria With {.Filter = "X_", .FilePath = folder})
         Assert.Equal(2, results.ExportedCount)
-        Assert.Equal({"X-1", "X-2"}, IO.File.ReadAllLines(results.ExportFile).Skip(1).Select(Function(line) line.Split(vbTab)(1)))
+        Assert.Equal({"X_1", "X_2"}, IO.File.ReadAllLines(results.ExportFile).Skip(1).Select(Function(line) line.Split(vbTab)(1)))
+        Assert.Equal(3, export.DoExport(New iDocExportCriteria With {.FilePath = folder}).ExportedCount)
         IO.Directory.Delete(folder, True)
     End Sub
 
