@@ -4,7 +4,7 @@
 Public Class iDocSyncProcessor
     Inherits BaseProcessor
 
-    Private Const FilterWhere As String = " FROM documents WHERE starts_with(document_number, @filter)"
+    Private Const FilterWhere As String = " FROM documents WHERE starts_with(document_number, coalesce(@filter, ''))"
 
     Public Sub New()
     End Sub
@@ -19,7 +19,7 @@ Public Class iDocSyncProcessor
     Public Function PerformInitialExportValidation(filter As String, filePath As String) As iDocSync.iDocExportResults
         Dim results As New iDocSync.iDocExportResults
         If String.IsNullOrWhiteSpace(filePath) OrElse Not Directory.Exists(filePath) Then results.Messages.Add($"The export folder '{filePath}' does not exist.")
-        If ExecuteScalar(Of Integer)("SELECT count(*)" & FilterWhere, New With {.filter = If(filter, String.Empty)}) = 0 Then
+        If ExecuteScalar(Of Integer)("SELECT count(*)" & FilterWhere, New With {filter}) = 0 Then
             results.Messages.Add($"No documents match the filter '{filter}'.")
         End If
         results.IsValid = results.Messages.Count = 0
@@ -41,7 +41,7 @@ Public Class iDocSyncProcessor
     Public Function DoExport(criteria As iDocExportCriteria) As iDocSync.iDocExportResults
         Dim results As iDocSync.iDocExportResults = PerformInitialExportValidation(criteria.Filter, criteria.FilePath)
         If Not results.IsValid Then Return results
-        Dim documents = Query(Of DocumentEntity)("SELECT document_id, document_number, record_date, book, page" & FilterWhere & " ORDER BY document_number", New With {.filter = If(criteria.Filter, String.Empty)})
+        Dim documents = Query(Of DocumentEntity)("SELECT document_id, document_number, record_date, book, page" & FilterWhere & " ORDER BY document_number", New With {criteria.Filter})
         results.ExportFile = Path.Combine(criteria.FilePath, $"idoc_export_{Date.Now:yyyyMMddHHmmssfff}.txt")
         File.WriteAllLines(results.ExportFile, {"DocumentId" & vbTab & "DocumentNumber" & vbTab & "RecordDate" & vbTab & "Book" & vbTab & "Page"}.Concat(
                            documents.Select(Function(document) String.Join(vbTab, document.DocumentId, document.DocumentNumber, document.RecordDate?.ToString("yyyy-MM-dd HH:mm:ss"), document.Book, document.Page))))
