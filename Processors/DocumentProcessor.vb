@@ -157,7 +157,7 @@ Public Class DocumentProcessor
     End Function
 
     Private Function _Search(Of T)(criteria As DocumentSearchCriteria(Of T), columns As String) As List(Of T)
-        Return Query(Of T)($"SELECT {columns} FROM documents WHERE {RecordDateFilter} AND (@DocumentNumber::text IS NULL OR document_number LIKE @DocumentNumber || '%') " &
+        Return Query(Of T)($"SELECT {columns} FROM documents WHERE {RecordDateFilter} AND (@DocumentNumber::text IS NULL OR starts_with(document_number, @DocumentNumber)) " &
                            "AND (@DepartmentId::integer IS NULL OR department_id = @DepartmentId) ORDER BY record_date, document_id", criteria)
     End Function
 

@@ -57,7 +57,7 @@ Public Class MarriageLicenseService
         ' required, and it is checked by IsNumericAndGreaterThanZero. When both are supplied, no
         ' check runs and both reach the processor.
         If String.IsNullOrWhiteSpace(criteria.EndReasonDescription) Then
-            Core.Argument.IsNumericAndGreaterThanZero(CInt(criteria.EndReasonId), "criteria.EndReasonId")
+            Core.Argument.IsNumericAndGreaterThanZero(criteria.EndReasonId.GetValueOrDefault(), "criteria.EndReasonId")
         ElseIf Not criteria.EndReasonId.HasValue Then
             Core.Argument.IsNotNullOrWhiteSpace(criteria.EndReasonDescription, "criteria.EndReasonDescription")
         End If
@@ -68,7 +68,7 @@ Public Class MarriageLicenseService
         ' This follows the same either-or rule as end reasons, applied to StateAbbreviation and
         ' StateId.
         If String.IsNullOrWhiteSpace(criteria.StateAbbreviation) Then
-            Core.Argument.IsNumericAndGreaterThanZero(CInt(criteria.StateId), "criteria.StateId")
+            Core.Argument.IsNumericAndGreaterThanZero(criteria.StateId.GetValueOrDefault(), "criteria.StateId")
         ElseIf Not criteria.StateId.HasValue Then
             Core.Argument.IsNotNullOrWhiteSpace(criteria.StateAbbreviation, "criteria.StateAbbreviation")
         End If
@@ -78,7 +78,7 @@ Public Class MarriageLicenseService
     Public Function GetMarriageRaceEntity(criteria As MarriageRaceCriteria) As MarriageRaceEntity
         ' This follows the same either-or rule, applied to RaceDescription and MarriageRaceId.
         If String.IsNullOrWhiteSpace(criteria.RaceDescription) Then
-            Core.Argument.IsNumericAndGreaterThanZero(CInt(criteria.MarriageRaceId), "criteria.MarriageRaceId")
+            Core.Argument.IsNumericAndGreaterThanZero(criteria.MarriageRaceId.GetValueOrDefault(), "criteria.MarriageRaceId")
         ElseIf Not criteria.MarriageRaceId.HasValue Then
             Core.Argument.IsNotNullOrWhiteSpace(criteria.RaceDescription, "criteria.RaceDescription")
         End If
