@@ -21,14 +21,14 @@ Public Class ApexProductsService
     End Sub
 
     Private Sub _InitializeProcessors()
-        _apexProductsProcessor = New Lazy(Of Processors.ApexProductsProcessor)(AddressOf _LoadCheckoutProcessor)
+        _apexProductsProcessor = New Lazy(Of Processors.ApexProductsProcessor)(AddressOf _LoadApexProductsProcessor)
     End Sub
 
     ''' <summary>
     ''' The Lazy runs this once on the first Value read. After that, every method in this
     ''' service reuses that one processor.
     ''' </summary>
-    Private Function _LoadCheckoutProcessor() As Processors.ApexProductsProcessor
+    Private Function _LoadApexProductsProcessor() As Processors.ApexProductsProcessor
         Return New Processors.ApexProductsProcessor()
     End Function
 #End Region

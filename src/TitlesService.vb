@@ -34,14 +34,14 @@ Public Class TitlesService
         ' The processor is built on the first .Value access, not here. Lazy's default mode builds
         ' it only once even under concurrent calls, and if the processor constructor throws, that
         ' exception is cached and rethrown on every later call.
-        _titlesProcessor = New Lazy(Of TitlesProcessor)(Function() _LoadDocumentProcessor)
+        _titlesProcessor = New Lazy(Of TitlesProcessor)(Function() _LoadTitlesProcessor)
 
     End Sub
 
     ''' <summary>
     ''' Loads the titles processor.
     ''' </summary>
-    Private Function _LoadDocumentProcessor() As TitlesProcessor
+    Private Function _LoadTitlesProcessor() As TitlesProcessor
 
         ' An empty, Nothing or whitespace connection string, including the one the parameterless
         ' constructor leaves in place, selects the processor's default connection.

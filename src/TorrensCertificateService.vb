@@ -34,14 +34,14 @@ Public Class TorrensCertificateService
 
         ' No processor or connection exists until a method here first reads .Value. A constructor
         ' failure is cached by Lazy and rethrown on each later call.
-        _torrensCertificateProcessor = New Lazy(Of TorrensCertificateProcessor)(Function() _LoadImageProcessor)
+        _torrensCertificateProcessor = New Lazy(Of TorrensCertificateProcessor)(Function() _LoadTorrensCertificateProcessor)
 
     End Sub
 
     ''' <summary>
     ''' Loads the torrens certificate processor.
     ''' </summary>
-    Private Function _LoadImageProcessor() As TorrensCertificateProcessor
+    Private Function _LoadTorrensCertificateProcessor() As TorrensCertificateProcessor
 
         ' A whitespace, empty or Nothing connection string falls back to the parameterless
         ' processor constructor, so New() and New("") behave the same.
