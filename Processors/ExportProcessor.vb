@@ -22,7 +22,7 @@ Public Class ExportProcessor
             "(SELECT string_agg(party_name, '; ' ORDER BY party_id) FROM parties WHERE document_id = d.document_id AND party_type = @Grantor) AS grantors, " &
             "(SELECT string_agg(party_name, '; ' ORDER BY party_id) FROM parties WHERE document_id = d.document_id AND party_type = @Grantee) AS grantees " &
             "FROM documents d WHERE d.document_id = ANY(@documentIds) ORDER BY d.document_number",
-            New With {.documentIds = documentIds.ToArray(), .Grantor = CInt(PartyTypes.Grantor), .Grantee = CInt(PartyTypes.Grantee)})
+            New With {.documentIds = documentIds.ToArray(), .Grantor = PartyTypes.Grantor, .Grantee = PartyTypes.Grantee})
     End Function
 
 End Class

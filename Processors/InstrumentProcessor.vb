@@ -103,7 +103,7 @@ Public Class InstrumentProcessor
     Public Function GetReportDefinitionIdForInstrumentTypeAndReportType(instrumentId As Integer, reportType As ReportTypes) As Integer
         Return ExecuteScalar(Of Integer)(
             "SELECT report_definition_id FROM instrument_report_definitions WHERE instrument_id = @instrumentId AND report_type = @reportType",
-            New With {instrumentId, .reportType = CInt(reportType)})
+            New With {instrumentId, reportType})
     End Function
 
     ''' <summary>
@@ -114,7 +114,7 @@ Public Class InstrumentProcessor
                    "INSERT INTO instrument_report_definitions (instrument_id, report_type, report_definition_id) VALUES (@instrumentTypeId, @reportType, @reportDefinitionId) " &
                    "ON CONFLICT (instrument_id, report_type) DO UPDATE SET report_definition_id = EXCLUDED.report_definition_id",
                    "DELETE FROM instrument_report_definitions WHERE instrument_id = @instrumentTypeId AND report_type = @reportType"),
-                New With {instrumentTypeId, .reportType = CInt(reportType), reportDefinitionId})
+                New With {instrumentTypeId, reportType, reportDefinitionId})
     End Sub
 
     Public Function GetInstrumentFormsForInstrumentType(instrumentTypeId As Integer) As List(Of InstrumentForm)
@@ -123,7 +123,7 @@ Public Class InstrumentProcessor
 
     Public Function GetInstrumentFormsForInstrumentAndReportType(instrumentTypes As List(Of Integer), reportType As ReportTypes) As List(Of InstrumentForm)
         Return Query(Of InstrumentForm)(FormsSelect & "instrument_id = ANY(@instrumentTypes) AND report_type = @reportType ORDER BY form_name",
-                                        New With {.instrumentTypes = instrumentTypes.ToArray(), .reportType = CInt(reportType)})
+                                        New With {.instrumentTypes = instrumentTypes.ToArray(), reportType})
     End Function
 
 #End Region

@@ -14,7 +14,7 @@ Public Class ReportsProcessor
     Public Function GetReportDefinitionComboBoxItemsByReportType(reportType As ReportTypes) As List(Of StandardComboBoxItem)
         Return Query(Of StandardComboBoxItem)(
             "SELECT report_definition_name AS display_text, report_definition_id AS value FROM report_definitions WHERE report_type = @reportType " &
-            "ORDER BY report_definition_name", New With {.reportType = CInt(reportType)})
+            "ORDER BY report_definition_name", New With {reportType})
     End Function
 
 End Class

@@ -33,8 +33,8 @@ Public Class TorrensCertificateProcessor
     End Function
 
     Public Function GetCertificateInternalTypeForCertificateType(certificateTypeId As Integer) As TorrensCertificateInternalTypes
-        Return CType(ExecuteScalar(Of Integer)("SELECT internal_type FROM torrens_certificate_types WHERE certificate_type_id = @certificateTypeId", New With {certificateTypeId}),
-                     TorrensCertificateInternalTypes)
+        Return ExecuteScalar(Of TorrensCertificateInternalTypes)("SELECT internal_type FROM torrens_certificate_types WHERE certificate_type_id = @certificateTypeId",
+                                                                 New With {certificateTypeId})
     End Function
 
 End Class
